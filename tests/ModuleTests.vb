@@ -7,6 +7,7 @@ Imports Xunit
 
 ' The module keeps its state in program settings, so these tests run one after another (one class).
 Public Class ModuleTests
+    Implements IDisposable
     Private ReadOnly m_app As String = CYSUtil.YSUtil_GetAppTitle()
     Private ReadOnly m_quotes As String = Path.GetTempFileName()
 
@@ -19,6 +20,11 @@ Public Class ModuleTests
         addIn.YSStartup(engine)
         Return addIn
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        DeleteSetting(m_app, "RandomQuotes", "QuotesFile")
+        File.Delete(m_quotes)
+    End Sub
 
     <Fact>
     Public Sub StartupRecordsAddInIdAndKeepsTheFirstEngine()
