@@ -211,12 +211,14 @@ ErrHandler:
         currentStep = 6
 
         ' Skips the lines of quotes already used. If the file is shorter than the saved index, the
-        ' index restarts at 1. The stream is then at its end, so this call gets no quote.
+        ' index restarts at 1 and the file is read again from its first line.
         If lastLine > 1 Then
             For i = 1 To lastLine - 1
                 tmp = reader.ReadLine()
                 If reader.EndOfStream Then
                     lastLine = 1
+                    reader.Close()
+                    reader = New StreamReader(quotesFile)
                     Exit For
                 End If
             Next i
@@ -242,9 +244,9 @@ ErrHandler:
                 While Trim(quote) = ""
                     lastLine = lastLine + 1
                     quote = reader.ReadLine()
-                    ' Reaching the end of the file while skipping blank lines restarts the index
-                    ' at 1.
-                    If reader.EndOfStream Then
+                    ' Reaching the end of the file while the lines read are still blank restarts
+                    ' the index at 1.
+                    If reader.EndOfStream And Trim(quote) = "" Then
                         currentStep = 14
                         eof = False
                         lastLine = 1

@@ -62,11 +62,27 @@ Public Class ModuleTests
         Assert.Equal("Thanks." & vbCrLf & vbCrLf & "First" & vbCrLf & "Second" & vbCrLf & "-----Original Message-----" & vbCrLf & "From: Ann", reply.Body)
     End Sub
 
+    ' Calls FetchQuote count times on a file of the given text, from the given QuotesIndex.
+    Private Function FetchQuotes(ByVal quotes As String, ByVal index As String, ByVal count As Integer) As String()
+        Dim addIn As CRandomQuotes = StartModule(New CInterfaceEngine, quotes)
+        SaveSetting(m_app, "RandomQuotes", "QuotesIndex", index)
+        Return Enumerable.Range(1, count).Select(Function(i) addIn.FetchQuote(m_quotes)).ToArray()
+    End Function
+
     <Fact>
     Public Sub FetchQuoteGivesTheQuotesInTurnThenStartsOver()
-        Dim addIn As CRandomQuotes = StartModule(New CInterfaceEngine, "One" & vbLf & vbLf & "Two" & vbLf & vbLf & "Three a" & vbLf & "Three b" & vbLf)
-        Dim quotes = Enumerable.Range(1, 4).Select(Function(i) addIn.FetchQuote(m_quotes)).ToArray()
-        Assert.Equal({"One" & vbCrLf, "Two" & vbCrLf, "Three a" & vbCrLf & "Three b" & vbCrLf, "One" & vbCrLf}, quotes)
+        Assert.Equal({"One" & vbCrLf, "Two" & vbCrLf, "Three a" & vbCrLf & "Three b" & vbCrLf, "One" & vbCrLf},
+                     FetchQuotes("One" & vbLf & vbLf & "Two" & vbLf & vbLf & "Three a" & vbLf & "Three b" & vbLf, "1", 4))
+    End Sub
+
+    <Fact>
+    Public Sub FetchQuoteGivesALastOneLineQuote()
+        Assert.Equal({"A" & vbCrLf, "B" & vbCrLf, "A" & vbCrLf, "B" & vbCrLf}, FetchQuotes("A" & vbLf & vbLf & "B" & vbLf, "1", 4))
+    End Sub
+
+    <Fact>
+    Public Sub FetchQuoteReadsFromTheStartWhenTheFileIsShorterThanTheIndex()
+        Assert.Equal({"A" & vbCrLf, "B" & vbCrLf, "A" & vbCrLf}, FetchQuotes("A" & vbLf & vbLf & "B" & vbLf, "9", 3))
     End Sub
 
     <Fact>
