@@ -27,6 +27,15 @@ Public Class ModuleTests
     End Sub
 
     <Fact>
+    Public Sub IdentityNamesTheModuleAndItsUser()
+        SaveSetting(m_app, "RandomQuotes", "UserName", "Ann")
+        Dim addIn As IModuleAPI = StartModule(New CInterfaceEngine, "")
+        Assert.Equal({"24", "RandomQuotes", "Random Quotes", "Ann"}, {addIn.Key, addIn.RegistryName, addIn.FriendlyName, addIn.User})
+        Assert.Matches("^\d+(\.\d+){3}$", addIn.Version)
+        DeleteSetting(m_app, "RandomQuotes", "UserName")
+    End Sub
+
+    <Fact>
     Public Sub StartupRecordsAddInIdAndKeepsTheFirstEngine()
         SaveSetting(m_app, "RandomQuotes", "AddInId", "0")
         Dim first As New CInterfaceEngine, second As New CInterfaceEngine
