@@ -328,8 +328,8 @@ ErrHandler:
             Else
                 If Not My.Computer.FileSystem.FileExists(quotesFile) Then
                     MsgBox("Error: Unable to obtain quote.  Reason: The quotes file (at " & quotesFile & ") cannot be found.", , m_friendlyName)
+                    ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred: Unable to obtain quote.  Reason: The quotes file (at " & quotesFile & ") cannot be found.", , "RandomQuotes.InsertRandomQuote")
                 End If
-                ElnetoShared.CYSUtil.YSUtil_MsgBox("Error occurred: Unable to obtain quote.  Reason: The quotes file (at " & quotesFile & ") cannot be found.", , "RandomQuotes.InsertRandomQuote")
             End If
 
 
