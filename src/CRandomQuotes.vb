@@ -138,9 +138,6 @@ ErrHandler:
     Private Function YSExplorerDeactivate(ByVal explorer As Explorer) As Integer Implements IModuleAPI.YSExplorerDeactivate
 
     End Function
-    Private Function YSInspectorDeactivate(ByVal inspector As Inspector) As Integer
-
-    End Function
 
 
     Private Function YSInspectorOpen(ByVal inspector As Inspector) As Integer Implements IModuleAPI.YSInspectorOpen
@@ -156,7 +153,7 @@ ErrHandler:
     Private Function YSInspectorActivate(ByVal inspector As Inspector) As Integer Implements IModuleAPI.YSInspectorActivate
 
     End Function
-    Private Function InspectorDeactivate(ByVal inspector As Inspector) As Integer Implements IModuleAPI.YSInspectorDeactivate
+    Private Function YSInspectorDeactivate(ByVal inspector As Inspector) As Integer Implements IModuleAPI.YSInspectorDeactivate
 
     End Function
 
