@@ -182,11 +182,11 @@ ErrHandler:
 
     Function FetchQuote(ByRef quotesFile As String) As String
         Dim i As Integer
-        Dim eof As Boolean
-        Dim tmp As String
+        Dim reading As Boolean
+        Dim quote As String
         FetchQuote = "Not Found"
 
-        Dim quote As String
+        Dim line As String
         Dim lastLine As Integer
         Dim reader As StreamReader
         Dim currentStep As Integer
@@ -211,7 +211,7 @@ ErrHandler:
         ' index restarts at 1 and the file is read again from its first line.
         If lastLine > 1 Then
             For i = 1 To lastLine - 1
-                tmp = reader.ReadLine()
+                reader.ReadLine()
                 If reader.EndOfStream Then
                     lastLine = 1
                     reader.Close()
@@ -223,49 +223,49 @@ ErrHandler:
 
         currentStep = 8
 
-        eof = True
+        reading = True
 
-        tmp = ""
+        quote = ""
 
         ' Non-blank lines are joined with CRLF. The first blank line ends the quote. The blank
         ' lines after it are counted, so the saved index lands on the next quote's first line.
-        While eof
+        While reading
             currentStep = 10
-            quote = reader.ReadLine()
+            line = reader.ReadLine()
 
             currentStep = 12
 
-            ' If the first line read is blank, tmp stays empty. This call then returns "Not Found"
-            ' and only moves the index past the blank lines.
-            If Trim(quote) = "" Then
-                While Trim(quote) = ""
+            ' If the first line read is blank, quote stays empty. This call then returns
+            ' "Not Found" and only moves the index past the blank lines.
+            If Trim(line) = "" Then
+                While Trim(line) = ""
                     lastLine = lastLine + 1
-                    quote = reader.ReadLine()
+                    line = reader.ReadLine()
                     ' Reaching the end of the file while the lines read are still blank restarts
                     ' the index at 1.
-                    If reader.EndOfStream And Trim(quote) = "" Then
+                    If reader.EndOfStream And Trim(line) = "" Then
                         currentStep = 14
-                        eof = False
+                        reading = False
                         lastLine = 1
                         Exit While
                     End If
                 End While
-                eof = False
+                reading = False
             Else
-                tmp = tmp & quote & vbCrLf
+                quote = quote & line & vbCrLf
                 lastLine = lastLine + 1
                 currentStep = 16
                 ' A quote whose last line is the final line of the file sets the index back to 1,
                 ' so the next call starts over.
                 If reader.EndOfStream Then
                     currentStep = 18
-                    eof = False
+                    reading = False
                     lastLine = 1
                 End If
             End If
         End While
 
-        If Trim(tmp) <> "" Then FetchQuote = tmp
+        If Trim(quote) <> "" Then FetchQuote = quote
 
         currentStep = 18
         SaveSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "QuotesIndex", CStr(lastLine))
