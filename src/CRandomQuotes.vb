@@ -300,8 +300,6 @@ ErrHandler:
         ' The wait cursor is set back to the default on both the normal and the error path.
         Cursor.Current = Cursors.WaitCursor
 
-        currentStep = 4
-
         currentStep = 6
 
         quotesFile = GetSetting(CYSUtil.YSUtil_GetAppTitle, m_section, "QuotesFile", "Not Found")
